@@ -30,7 +30,7 @@ Public Class DAL_IssuePaymentChqDetls
     Dim P_strType As String
     Dim strLogDtTime As String
     Dim objBSyGen As New clsWELNONOGEN
-    Dim objdb As New FRW.TTDataAccess.DataAccess
+    Dim objdb As New DataAccess
     Dim objTxn As New FRW.TTDataAccess.DAComCon
     Dim objTTDepr As New FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage

@@ -137,7 +137,7 @@ Public Class DAL_DataLayer
             Dim intVal1 As String, strVal1 As String
             ' Only the whole part is grouped. The decimals held in strDecVal are appended at the
             ' end.
-            intVal1 = Math.Floor(CDbl(strDigits))
+            intVal1 = strDigi & Math.Floor(Math.Abs(CDbl(strDigits)))
 
             intVal = IIf(intVal1 < "0.00", -1, 1)
 
@@ -260,7 +260,7 @@ Public Class DAL_DataLayer
                 End If
             Next
             Dim intVal1 As String, strVal1 As String
-            intVal1 = Math.Floor(CDbl(strDigits))
+            intVal1 = strDigi & Math.Floor(Math.Abs(CDbl(strDigits)))
 
             intVal = IIf(intVal1 < "0.00", -1, 1)
 

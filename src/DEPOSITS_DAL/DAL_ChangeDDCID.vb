@@ -58,7 +58,7 @@ Public Class DAL_ChangeDDCID
     Dim objUnAuth As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
     Dim objtll As New StrManip
     Dim objbr As New WELNONO.BRValidation.ClsBRValidation
-    Dim objIRC As New clsIRC_IntRoutine
+    Dim objIRC As New DAL_IntRoutines
 #End Region
 
 #Region "Caption and Schema Control"

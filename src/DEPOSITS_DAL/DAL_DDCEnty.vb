@@ -32,7 +32,7 @@ Public Class DAL_DDCEnty
 
     Private objBSyGen As New WELNONO.WELNONOGEN.clsWELNONOGEN
 
-    Dim objdb As New TTDataAccess.FRW.TTDataAccess.DataAccess
+    Dim objdb As New DataAccess
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Dim objTTDepr As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage

@@ -31,7 +31,7 @@ Public Class DAL_DepAcctCreation
     Dim strgroup(2) As String
 
     Dim objBSyGen As New WELNONOGEN.clsWELNONOGEN
-    Dim objdb As New TTDataAccess.FRW.TTDataAccess.DataAccess
+    Dim objdb As New DataAccess
     Dim objTxn As New TTDataAccess.FRW.TTDataAccess.DAComCon
     Dim objTTDepr As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
@@ -39,7 +39,7 @@ Public Class DAL_DepAcctCreation
     Dim objUnAuth As New WELNONOFRW.FRW.TTUnAuthorized.TTUnAuthorized
     Dim objtll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim objbr As New BRValidation.ClsBRValidation
-    Dim objIRC As New clsIRC_IntRoutine
+    Dim objIRC As New DAL_IntRoutines
 
 
     Property ScrXmlSchema() As String

@@ -64,7 +64,7 @@ Public Class DAL_RenewalDetails
     Private objtll As New WELNONOFRW.FRW.TTDeveloper.StrManip
     '*****objbr variable is declared in If CREATE or Delete is for savecreate variable
     Private objbr As New WELNONO.BRValidation.ClsBRValidation
-    Private objIRC As New clsIRC_IntRoutine
+    Private objIRC As New DAL_IntRoutines
     Public Sub New()
 
     End Sub

@@ -1,0 +1,4 @@
+Namespace BRValidation
+    Public Class ClsBRValidation
+    End Class
+End Namespace

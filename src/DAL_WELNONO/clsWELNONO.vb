@@ -1,0 +1,4 @@
+Namespace DAL_WELNONO
+    Public Class clsWELNONO
+    End Class
+End Namespace

@@ -1,0 +1,4 @@
+Namespace WELNONOGEN
+    Public Class clsWELNONOGEN
+    End Class
+End Namespace
