@@ -171,7 +171,7 @@ Public Class DataAccess : Inherits MarshalByRefObject
     Function FuncGetRecordCount(ByRef dsObj As DataSet, ByRef cnObj As Object) As Integer
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                Return SQLComp.FuncGetRecordCount(dsObj, cnObj)
+                Return SQLComp.FuncGetRecordCount(dsObj)
             End If
         Catch
             Call Err.Raise(Err.Number)
@@ -199,7 +199,7 @@ Public Class DataAccess : Inherits MarshalByRefObject
     Function FuncGetRecordCount(ByRef drObj As Object, ByRef cnObj As Object) As Integer
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                Return objSqlComp.FuncGetRecordCount(drObj, cnObj)
+                Return objSqlComp.FuncGetRecordCount(drObj)
             End If
         Catch
             Call Err.Raise(Err.Number)
@@ -230,7 +230,7 @@ Public Class DataAccess : Inherits MarshalByRefObject
     Function FuncRecordExists(ByRef drObj As Object, ByRef cnObj As Object) As Boolean
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                Return objSqlComp.FuncRecordExists(drObj, cnObj)
+                Return objSqlComp.FuncRecordExists(drObj)
             End If
         Catch
             Call Err.Raise(Err.Number)
@@ -267,7 +267,7 @@ Public Class DataAccess : Inherits MarshalByRefObject
     Function FuncRecordExists(ByRef dsObj As DataSet, ByRef cnObj As Object) As Boolean
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                Return SQLComp.FuncRecordExists(dsObj, cnObj)
+                Return SQLComp.FuncRecordExists(dsObj)
             End If
         Catch
             Call Err.Raise(Err.Number)
@@ -323,12 +323,12 @@ Public Class DataAccess : Inherits MarshalByRefObject
     End Function
 
     ''' <summary>
-    ''' Declared without a type, so this returns Object and, with no Return, always Nothing.
+    ''' Declared without a type, so this returns Object: SQLComp's transaction.
     ''' </summary>
     Function FuncBeginTrans(ByRef cnObj As Object)
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                SQLComp.FuncBeginTrans(cnObj)
+                Return SQLComp.FuncBeginTrans(cnObj)
             End If
         Catch
             Call Err.Raise(Err.Number)
@@ -342,7 +342,7 @@ Public Class DataAccess : Inherits MarshalByRefObject
     Function FuncBeginTrans(ByRef cnObj As Object, ByRef strIsolationlevel As IsolationLevel)
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                SQLComp.FuncBeginTrans(cnObj, strIsolationlevel)
+                Return SQLComp.FuncBeginTrans(cnObj, strIsolationlevel)
             End If
         Catch
             Call Err.Raise(Err.Number)

@@ -219,7 +219,9 @@ Namespace DAL_Deposits
         End Function
         Public Shared Function FuncReturnTXTFile(ByVal strXMLFile As String, ByVal strSourceFile As String, ByVal strXSLFile As String) As Boolean
             Try
+                xsltObj = New XslTransform
                 xsltObj.Load(strXSLFile)
+                xsltObj.Transform(strXMLFile, strSourceFile)
                 FuncReturnTXTFile = True
             Catch objex As Exception
                 FuncReturnTXTFile = False
@@ -229,7 +231,9 @@ Namespace DAL_Deposits
         End Function
         Public Shared Function FuncReturnHTMLFile(ByVal strXMLFile As String, ByVal strHTMLFile As String, ByVal strXSLFile As String) As Boolean
             Try
+                xsltObj = New XslTransform
                 xsltObj.Load(strXSLFile)
+                xsltObj.Transform(strXMLFile, strHTMLFile)
                 FuncReturnHTMLFile = True
             Catch objex As Exception
                 FuncReturnHTMLFile = False
@@ -429,7 +433,7 @@ Namespace DAL_Deposits
         Public Shared Function FuncUpdInXMLFile(ByRef objDT As DataTable, ByVal strSourceFile As String) As Boolean
             Try
                 objDS = New DataSet
-                objDT = New DataTable
+                If objDT.DataSet Is Nothing Then objDS.Tables.Add(objDT)
                 objDS = objDT.DataSet
                 objDS.WriteXml(strSourceFile)
                 FuncUpdInXMLFile = True
@@ -442,9 +446,11 @@ Namespace DAL_Deposits
         Public Shared Function FuncUpdXMLInDB(ByVal strSourceFile As String, ByRef cnObj As SqlConnection) As Boolean
             Try
                 objDS = New DataSet
-                cbSQL = New SqlCommandBuilder(daSQL)
                 objDS.ReadXml(strSourceFile)
-                daSQL.Update(objDS)
+                ' The file's rows go into the table that its table is named after.
+                daSQL = New SqlDataAdapter("SELECT * FROM [" & objDS.Tables(0).TableName.Replace("]", "]]") & "]", cnObj)
+                cbSQL = New SqlCommandBuilder(daSQL)
+                daSQL.Update(objDS, objDS.Tables(0).TableName)
                 FuncUpdXMLInDB = True
             Catch objex As Exception
                 FuncUpdXMLInDB = False
@@ -466,6 +472,12 @@ Namespace DAL_Deposits
         End Function
         Public Shared Function FuncBeginTrans(ByRef cnObj As SqlConnection, ByVal strIsoLevel As UdtIsolationLevel) As SqlTransaction
             Try
+                ' Any other value is a System.Data.IsolationLevel handed on by DataAccess, used as it is.
+                Select Case strIsoLevel
+                    Case UdtIsolationLevel.NeverBothersaboutthechange : Return cnObj.BeginTransaction(IsolationLevel.ReadUncommitted)
+                    Case UdtIsolationLevel.ReadsCommittedDataOnly : Return cnObj.BeginTransaction(IsolationLevel.ReadCommitted)
+                    Case Else : Return cnObj.BeginTransaction(CType(strIsoLevel, IsolationLevel))
+                End Select
             Catch objex As Exception
                 Err.Raise(Err.Number)
             End Try

@@ -226,12 +226,12 @@ Public Class Session
                 Loop While reader.NextResult()
                 Dim affected As Integer = reader.RecordsAffected
                 If isRpc Then
-                    If affected >= 0 Then out.Done(&HFF, DoneMore Or DoneCount, affected)
+                    If affected >= 0 Then out.Done(&HFF, DoneMore Or DoneCount, affected, 0)
                     out.B(&H79)
                     out.I4(0)
                     out.Done(&HFE, 0, 0)
                 Else
-                    out.Done(&HFD, If(affected >= 0, DoneCount, 0), Math.Max(affected, 0))
+                    out.Done(&HFD, If(affected >= 0, DoneCount, 0), Math.Max(affected, 0), 0)
                 End If
             End Using
         End Using

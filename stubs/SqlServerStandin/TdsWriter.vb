@@ -45,11 +45,14 @@ Public Class TdsWriter
         Bytes(content)
     End Sub
 
-    ''' <summary>DONE (&amp;HFD), DONEPROC (&amp;HFE) or DONEINPROC (&amp;HFF).</summary>
-    Public Sub Done(ByVal type As Integer, ByVal status As Integer, ByVal count As Long)
+    ''' <summary>
+    ''' DONE (&amp;HFD), DONEPROC (&amp;HFE) or DONEINPROC (&amp;HFF). SqlClient takes the count as affected
+    ''' rows unless the command is a SELECT (&amp;HC1).
+    ''' </summary>
+    Public Sub Done(ByVal type As Integer, ByVal status As Integer, ByVal count As Long, Optional ByVal command As Integer = &HC1)
         B(type)
         U2(status)
-        U2(&HC1)
+        U2(command)
         I8(count)
     End Sub
 
