@@ -284,8 +284,7 @@ Public Class Session
             p += 2 + n * 2
             values.Add(ReadValue(message, p))
         End While
-        name = name.Replace("[", "").Replace("]", "")
-        name = name.Substring(name.LastIndexOf("."c) + 1)
+        name = Bare(name)
         Try
             If name.Equals("sp_procedure_params_100_managed", StringComparison.OrdinalIgnoreCase) Then
                 ProcedureParameters(CStr(values(0)))
@@ -303,6 +302,12 @@ Public Class Session
             out.Done(&HFE, DoneError, 0)
         End Try
     End Sub
+
+    ''' <summary>A procedure's name without its database, schema and [ ] quoting.</summary>
+    Private Shared Function Bare(ByVal name As String) As String
+        name = name.Replace("[", "").Replace("]", "")
+        Return name.Substring(name.LastIndexOf("."c) + 1)
+    End Function
 
     ''' <summary>The procedure's declared parameters: name, mode, type, length, precision and scale.</summary>
     Private Function Declared(ByVal procedure As String) As List(Of Object())
@@ -329,8 +334,7 @@ Public Class Session
 
     ''' <summary>DeriveParameters' question, answered from information_schema.PARAMETERS.</summary>
     Private Sub ProcedureParameters(ByVal procedure As String)
-        procedure = procedure.Replace("[", "").Replace("]", "")
-        procedure = procedure.Substring(procedure.LastIndexOf("."c) + 1)
+        procedure = Bare(procedure)
         Dim columns As New List(Of Column) From {
             New Column("PARAMETER_NAME", "S"), New Column("PARAMETER_TYPE", "I2"), New Column("MANAGED_DATA_TYPE", "I2"),
             New Column("CHARACTER_MAXIMUM_LENGTH", "I4"), New Column("NUMERIC_PRECISION", "I2"), New Column("NUMERIC_SCALE", "I2")}
