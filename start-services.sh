@@ -17,9 +17,10 @@ GRANT ALL ON WELNONO.* TO 'welnono'@'localhost';
 GRANT ALL ON WELNONO.* TO 'welnono'@'127.0.0.1';
 SQL
 mysql -uroot WELNONO < src/Database/WELNONO.sql
-if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then
+listening() { (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; }
+if ! listening; then
   dotnet build stubs/SqlServerStandin/SqlServerStandin.vbproj -c Release -v q -nologo
   (nohup mono stubs/SqlServerStandin/bin/Release/net48/SqlServerStandin.exe > /tmp/welnono-standin.log 2>&1 &)
-  for i in $(seq 60); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 1; done
+  for i in $(seq 60); do listening && break; sleep 1; done
 fi
-(exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null || { echo "the SQL Server stand-in did not start"; exit 1; }
+listening || { echo "the SQL Server stand-in did not start"; exit 1; }

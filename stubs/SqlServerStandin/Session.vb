@@ -200,8 +200,7 @@ Public Class Session
                 Execute(New MySqlCommand(ForMariaDb(sql), db), False)
             End If
         Catch ex As Exception
-            out.Error(Number(ex), ex.Message)
-            out.Done(&HFD, DoneError, 0)
+            Fail(ex, &HFD)
         End Try
     End Sub
 
@@ -298,8 +297,7 @@ Public Class Session
                 CallProcedure(name, names, values)
             End If
         Catch ex As Exception
-            out.Error(Number(ex), ex.Message)
-            out.Done(&HFE, DoneError, 0)
+            Fail(ex, &HFE)
         End Try
     End Sub
 
@@ -422,14 +420,15 @@ Public Class Session
             End Select
             out.Done(&HFD, 0, 0)
         Catch ex As Exception
-            out.Error(Number(ex), ex.Message)
-            out.Done(&HFD, DoneError, 0)
+            Fail(ex, &HFD)
         End Try
     End Sub
 
-    Private Shared Function Number(ByVal ex As Exception) As Integer
-        Return If(TypeOf ex Is MySqlException, CType(ex, MySqlException).Number, 50000)
-    End Function
+    ''' <summary>ERROR with MariaDB's number (50000 for the stand-in's own), then the DONE of its kind.</summary>
+    Private Sub Fail(ByVal ex As Exception, ByVal doneType As Integer)
+        out.Error(If(TypeOf ex Is MySqlException, CType(ex, MySqlException).Number, 50000), ex.Message)
+        out.Done(doneType, DoneError, 0)
+    End Sub
 
     Private Sub Run(ByVal sql As String)
         Using cmd As New MySqlCommand(sql, db)
