@@ -456,11 +456,12 @@ Public Class DAL_DataLayer
             objconn = New SqlConnection
             objda.FuncOpenConnection(MBRController, objconn)
             objda.FuncExecuteSP(objconn, strprocName, colparamVal, DataAccess.UdtCnnType.Updation)
-            objconn = Nothing
             Return True
         Catch
             Return False
         Finally
+            objconn.Close()
+            objconn = Nothing
         End Try
 
     End Function
@@ -554,11 +555,12 @@ Public Class DAL_DataLayer
             objconn = New SqlConnection
             objda.FuncOpenConnection(MBRInbound, objconn)
             objda.FuncExecuteSP(objconn, strprocName, colparamVal, DataAccess.UdtCnnType.Updation)
-            objconn = Nothing
             Return True
         Catch
             Return False
         Finally
+            objconn.Close()
+            objconn = Nothing
         End Try
 
     End Function

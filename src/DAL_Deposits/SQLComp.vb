@@ -6,18 +6,18 @@ Namespace DAL_Deposits
     Public Class SQLComp
         Inherits MarshalByRefObject
         ''' <summary>
-        ''' All working objects are Shared, so every call writes to the same fields. Methods set
-        ''' them back to Nothing in Finally, and this does not change a value that has already been
-        ''' returned.
+        ''' All working objects are Shared and ThreadStatic, so concurrent calls on other threads
+        ''' keep fields of their own. Methods set them back to Nothing in Finally, and this does not
+        ''' change a value that has already been returned.
         ''' </summary>
-        Private Shared objDS As DataSet
-        Private Shared objDT As DataTable
-        Private Shared cmdSQL As SqlCommand
-        Private Shared drSQL As SqlDataReader
-        Private Shared daSQL As New SqlDataAdapter
-        Private Shared cbSQL As SqlCommandBuilder
-        Private Shared xsltObj As New XslTransform
-        Private Shared ParamSQL As SqlParameter
+        <ThreadStatic> Private Shared objDS As DataSet
+        <ThreadStatic> Private Shared objDT As DataTable
+        <ThreadStatic> Private Shared cmdSQL As SqlCommand
+        <ThreadStatic> Private Shared drSQL As SqlDataReader
+        <ThreadStatic> Private Shared daSQL As New SqlDataAdapter
+        <ThreadStatic> Private Shared cbSQL As SqlCommandBuilder
+        <ThreadStatic> Private Shared xsltObj As New XslTransform
+        <ThreadStatic> Private Shared ParamSQL As SqlParameter
         Public Enum UdtIsolationLevel
             NeverBothersaboutthechange
             ReadsCommittedDataOnly
@@ -317,7 +317,7 @@ Namespace DAL_Deposits
                 Err.Raise(Err.Number)
             Finally
                 cmdSQL = Nothing
-                drSQL.Close()
+                If drSQL IsNot Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function
@@ -335,7 +335,7 @@ Namespace DAL_Deposits
                 Err.Raise(Err.Number)
             Finally
                 cmdSQL = Nothing
-                drSQL.Close()
+                If drSQL IsNot Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function
@@ -398,7 +398,7 @@ Namespace DAL_Deposits
                 Err.Raise(Err.Number)
             Finally
                 cmdSQL = Nothing
-                drSQL.Close()
+                If drSQL IsNot Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function
@@ -416,7 +416,7 @@ Namespace DAL_Deposits
                 Err.Raise(Err.Number)
             Finally
                 cmdSQL = Nothing
-                drSQL.Close()
+                If drSQL IsNot Nothing Then drSQL.Close()
                 drSQL = Nothing
             End Try
         End Function

@@ -121,6 +121,14 @@ Public Class ProcedureTests
         StringAssert.DoesNotContain("Dep_tDDCUpLoad", upload.Fn_DEP_sSelDDCUpLoadDetl("U1", "PT1", "DDC7", "4", "2024-05-06"))
     End Sub
 
+    ''' <summary>The database session behind the connection that the pool hands out next.</summary>
+    Private Function PooledSession() As Object
+        Using cn As New SqlConnection
+            SQLComp.FuncOpenConnection(Db.ConString, cn)
+            Return SQLComp.FuncReturnDataTbl("SELECT CONNECTION_ID()", cn).Rows(0)(0)
+        End Using
+    End Function
+
     <Test>
     Public Sub DataLayerFillsDataSetsFromProcedures()
         Dim layer As New DAL_DataLayer
@@ -133,16 +141,20 @@ Public Class ProcedureTests
     <Test>
     Public Sub DataLayerReportsWhetherAProcedureChangedData()
         Dim layer As New DAL_DataLayer
+        Dim session As Object = PooledSession()
         Assert.IsTrue(layer.fnexecuteSp("TST_iBranch", Db.Values("PT2", "Adyar")))
         Assert.AreEqual("Adyar", layer.fnspRtnDs("sSelBrName", Db.Values("PT2")).Tables(0).Rows(0)("BrName"))
         Assert.IsFalse(layer.fnexecuteSp("TST_iBranch", Db.Values("PT2", "Adyar again")))
+        Assert.AreEqual(session, PooledSession(), "the connection went back to the pool")
     End Sub
 
     <Test>
     Public Sub InboundFormsReachTheSameDatabase()
         Dim layer As New DAL_DataLayer
+        Dim session As Object = PooledSession()
         Assert.IsTrue(layer.fnexecuteSpInDB("TST_iBranch", Db.Values("PT3", "Tambaram")))
         Assert.IsFalse(layer.fnexecuteSpInDB("TST_iBranch", Db.Values("PT3", "Tambaram")))
+        Assert.AreEqual(session, PooledSession(), "the connection went back to the pool")
         Assert.AreEqual("Tambaram", layer.fnspRtnDsInDB("sSelBrName", Db.Values("PT3")).Tables(0).Rows(0)("BrName"))
         Assert.AreEqual(1, layer.fnspRtnDsInDB("TST_sSelBranches").Tables(0).Select("BrID = 'PT3'").Length)
     End Sub

@@ -242,5 +242,32 @@ Public Class SqlCompTests
         Assert.Catch(Of Exception)(Sub() da.FuncReturnDataset("SELECT * FROM TST_tMissing", cnObj))
         Assert.Catch(Of Exception)(Sub() da.FuncAffectedRowCnt("INSERT INTO TST_tItem (ItemID, ItemName) VALUES (1, 'again')", cnObj))
         Assert.Catch(Of Exception)(Sub() da.FuncSPRtnDS(cnObj, "TST_sMissing", Db.Values(1)))
+        Assert.IsNotInstanceOf(Of NullReferenceException)(Assert.Catch(Sub() SQLComp.FuncGetRecordCount("SELECT * FROM TST_tMissing", cn)))
+        Assert.IsNotInstanceOf(Of NullReferenceException)(Assert.Catch(Sub() SQLComp.FuncRecordExists("SELECT * FROM TST_tMissing", cn, Nothing)))
+    End Sub
+
+    <Test>
+    Public Sub QueriesOnTwoThreadsEachGetTheirOwnAnswer()
+        Dim wrong As New Collections.Concurrent.ConcurrentBag(Of String)
+        Dim query = Sub(last As Object)
+                        Using own As New SqlConnection
+                            SQLComp.FuncOpenConnection(Db.ConString, own)
+                            For i As Integer = 1 To 100
+                                Try
+                                    Dim rows As Integer = SQLComp.FuncReturnDataTbl("SELECT * FROM TST_tItem WHERE ItemID <= " & last, own).Rows.Count
+                                    If rows <> last Then wrong.Add(rows & " rows, not " & last)
+                                Catch ex As Exception
+                                    wrong.Add(ex.Message)
+                                End Try
+                            Next
+                        End Using
+                    End Sub
+        Dim threads = {New Threading.Thread(query), New Threading.Thread(query)}
+        threads(0).Start(2)
+        threads(1).Start(3)
+        For Each thread As Threading.Thread In threads
+            thread.Join()
+        Next
+        Assert.IsEmpty(wrong)
     End Sub
 End Class
