@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
-# Starts what the jobs need, as root: MariaDB when it is not running, the WELNONO database and its
-# login, the schema (src/Database/WELNONO.sql), then the SQL Server stand-in (stubs/SqlServerStandin)
-# on 127.0.0.1:1433; waits until the stand-in accepts connections.
+# Starts what the tests and the example need, as root: MariaDB when it is not running, the WELNONO
+# database and its login, the schema (src/Database/WELNONO.sql), then the SQL Server stand-in
+# (stubs/SqlServerStandin) on 127.0.0.1:1433; waits until the stand-in accepts connections.
 set -euo pipefail
 cd "$(dirname "$0")"
 if ! mysqladmin ping --silent 2>/dev/null; then

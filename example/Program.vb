@@ -1,4 +1,4 @@
-' A business layer's part: it adds a branch and a product of its own, then prints what a few jobs answer.
+' A business layer's part: it adds a branch and a product of its own, then prints what a few calls answer.
 Imports System.Configuration
 Imports WELNONO
 Imports WELNONO.DAL_Deposits

@@ -2,7 +2,7 @@ Imports WELNONO
 Imports WELNONO.DAL_Deposits
 Imports WELNONO.DEPOSITS_DAL
 
-''' <summary>Parts B and C: stored procedures through the framework's DAComCon and DAL_DataLayer.</summary>
+''' <summary>Stored procedures through the framework's DAComCon and DAL_DataLayer.</summary>
 <TestFixture>
 Public Class ProcedureTests
     <OneTimeSetUp>

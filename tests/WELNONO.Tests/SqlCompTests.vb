@@ -1,7 +1,7 @@
 Imports System.IO
 Imports WELNONO.DAL_Deposits
 
-''' <summary>Part D: SQLComp and its facade DataAccess, as a caller uses them.</summary>
+''' <summary>SQLComp and its facade DataAccess, as a caller uses them.</summary>
 <TestFixture>
 Public Class SqlCompTests
     Private da As DataAccess
