@@ -1,4 +1,4 @@
-Imports DataAccess.DataAccess.DAComCon
+Imports TTDataAccess.FRW.TTDataAccess.DAComCon
 Imports System.Data.OleDb
 Imports System.Data
 Imports System.Data.SqlClient

@@ -1,6 +1,6 @@
 Imports System.Configuration
 Imports System.Data.SqlClient
-Imports DataAccess.DataAccess
+Imports WELNONO.DAL_Deposits
 Imports System.Data
 Imports System.Data.OleDb
 Imports System.Data.Common

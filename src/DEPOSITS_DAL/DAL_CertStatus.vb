@@ -2,7 +2,7 @@
 Imports System.Data.SqlClient
 Imports System.Data
 Imports TTDataAccess.FRW.TTDataAccess
-Imports System.EventLog
+Imports System.Diagnostics.EventLog
 Imports WELNONOFRW.FRW.CBS_Config
 Imports WELNONOFRW.FRW.TTDeveloper
 #End Region

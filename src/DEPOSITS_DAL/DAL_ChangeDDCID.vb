@@ -10,7 +10,7 @@ Imports WELNONOFRW.FRW.TTXMLMessage
 Imports WELNONOFRW.FRW.CBS_Config
 Imports WELNONOFRW.FRW.TTDeveloper
 Imports TTDataAccess.FRW
-Imports System.EventLog
+Imports System.Diagnostics.EventLog
 
 #End Region
 

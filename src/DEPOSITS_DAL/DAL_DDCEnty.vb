@@ -1,5 +1,5 @@
-Imports DataAccess.DataAccess
-Imports DataAccess.DataAccess.DAComCon
+Imports WELNONO.DAL_Deposits
+Imports TTDataAccess.FRW.TTDataAccess.DAComCon
 Imports System.Data
 Imports System.Data.OleDb
 Imports WELNONO.WELNONOGEN
