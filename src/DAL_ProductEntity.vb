@@ -85,7 +85,6 @@ Public Class DAL_ProductEntity
     Public Function FnGenID(ByVal strUniqueID As String, ByVal strPurpose As String, Optional ByVal strBrID As String = "") As String
 
         Try
-            Dim DSObj As New DataSet
             Dim dsDetl As New DataSet
 
             ' The sequence creator answers in XML, so it is turned back into a DataSet before
@@ -93,9 +92,7 @@ Public Class DAL_ProductEntity
             dsDetl = objtll.FnXMLToDS(objseq.GetNextValue(strUniqueID, strPurpose, strBrID), "")
             If dsDetl.Tables.Count > 0 Then
                 If (dsDetl.Tables(0).Rows.Count > 0) Then
-                    Dim strnextval As String
-                    strnextval = CType(dsDetl.Tables(0).Rows(0).Item("Value"), String)
-                    Return strnextval
+                    Return CType(dsDetl.Tables(0).Rows(0).Item("Value"), String)
                 End If
             End If
         Catch
@@ -111,7 +108,6 @@ Public Class DAL_ProductEntity
     ''' </summary>
     Public Function FnSetID(ByVal strUniqueID As String, ByVal strCurVal As String, ByVal strPurpose As String, Optional ByVal strBrID As String = "") As String
         Try
-            Dim DSObj As New DataSet
             Dim dsDetl As New DataSet
 
             dsDetl = objtll.FnXMLToDS(objseq.SetNextValue(strUniqueID, strCurVal, strPurpose, "", strBrID), "")
@@ -188,8 +184,6 @@ Public Class DAL_ProductEntity
     Public Function FnChkToplvl(ByVal struniqueid As String, ByVal strtop As String) As String
 
         Try
-            Dim strsqlqry As String
-
             DSObj = New DataSet
             colParam = New Collection
             colParam.Add(strtop)
@@ -198,12 +192,9 @@ Public Class DAL_ProductEntity
             DSObj = objtxn.FuncSPRtnDS(struniqueid, "SAM_sChkTopLevel", colParam)
             If DSObj.Tables.Count <> 0 Then
                 If DSObj.Tables(0).Rows.Count > 0 Then
-                    strsqlqry = "1"
-                    strsqlqry = objtll.FnDSToXML(DSObj)
-                    Return strsqlqry
+                    Return objtll.FnDSToXML(DSObj)
                 Else
-                    strsqlqry = ""
-                    Return strsqlqry
+                    Return ""
                 End If
             End If
 

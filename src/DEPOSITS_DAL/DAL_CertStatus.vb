@@ -62,7 +62,6 @@ Public Class DAL_CertStatus
     ''' </summary>
     Function Fn_sSelPrID(ByVal struniqueid As String, ByVal strPrID As String) As String
         Try
-            Dim strtest As String
             DSObj = New DataSet
             colParam = New Collection
             colParamName = New Collection
@@ -72,12 +71,9 @@ Public Class DAL_CertStatus
 
             If Not DSObj.Tables.Count = 0 Then
                 If DSObj.Tables(0).Rows.Count > 0 Then
-                    strtest = "1"
-                    strtest = objtll.FnDSToXML(DSObj)
-                    Return strtest
+                    Return objtll.FnDSToXML(DSObj)
                 Else
-                    strtest = ""
-                    Return strtest
+                    Return ""
                 End If
             End If
         Catch ex As Exception

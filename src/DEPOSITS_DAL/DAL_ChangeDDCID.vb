@@ -78,7 +78,6 @@ Public Class DAL_ChangeDDCID
     ''' </summary>
     Function Fn_sSelPrID(ByVal strunqId As String, ByVal strPrID As String) As String
         Try
-            Dim strtest As String
             ' Fields are rebuilt on every call, so results from an earlier call never leak into
             ' this one.
             DSObj = New DataSet
@@ -88,12 +87,9 @@ Public Class DAL_ChangeDDCID
             DSObj = objTxn.FuncSPRtnDS(strunqId, "SAM_sSelPrID", colParam)
             If Not DSObj.Tables.Count = 0 Then
                 If DSObj.Tables(0).Rows.Count > 0 Then
-                    strtest = "1"
-                    strtest = objtll.FnDSToXML(DSObj)
-                    Return strtest
+                    Return objtll.FnDSToXML(DSObj)
                 Else
-                    strtest = ""
-                    Return strtest
+                    Return ""
                 End If
             End If
         Catch ex As Exception

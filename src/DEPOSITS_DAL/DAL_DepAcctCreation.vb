@@ -58,7 +58,6 @@ Public Class DAL_DepAcctCreation
     ''' </summary>
     Public Function Fn_sSelPrID(ByVal struniqueid As String, ByVal strPrID As String) As String
         Try
-            Dim strXml As String
             DSObj = New DataSet
             colParam = New Collection
             colParamName = New Collection
@@ -68,12 +67,9 @@ Public Class DAL_DepAcctCreation
             DSObj = objTxn.FuncSPRtnDS(struniqueid, "SAM_sSelPrID", colParam)
             If DSObj.Tables.Count <> 0 Then
                 If DSObj.Tables(0).Rows.Count > 0 Then
-                    strXml = "1"
-                    strXml = objtll.FnDSToXML(DSObj)
-                    Return strXml
+                    Return objtll.FnDSToXML(DSObj)
                 Else
-                    strXml = ""
-                    Return strXml
+                    Return ""
                 End If
             End If
         Catch ex As Exception

@@ -194,7 +194,6 @@ Namespace DEPOSITS_DAL
                 If dsValue.Tables.Count > 0 Then
                     If dsValue.Tables(0).Rows.Count > 0 Then
                         strnewVal = dsValue.Tables(0).Rows(0).Item("Value")
-                        strnewVal = dsValue.Tables(0).Rows(0).Item("Value")
                         dsChanged = objtll.FnXMLToDS(objseq.SetNextValue(strUnqID, strnewVal, strPurpose, "", strBrID))
                         If dsChanged.Tables(0).Rows(0).Item("Changed") <> "0" Then
                             strnewVal = dsChanged.Tables(0).Rows(0).Item("Value")

@@ -81,7 +81,6 @@ Public Class DAL_PREmeturetitycalculation
     Public Function Fn_sSelPrID(ByVal struniqueid As String, ByVal strPrID As String) As String
 
         Try
-            Dim strsqlqry As String
             DSObj = New DataSet
             colParam = New Collection
             colParamName = New Collection
@@ -91,12 +90,9 @@ Public Class DAL_PREmeturetitycalculation
           
             If DSObj.Tables.Count <> 0 Then
                 If DSObj.Tables(0).Rows.Count > 0 Then
-                    strsqlqry = "1"
-                    strsqlqry = objtll.FnDSToXML(DSObj)
-                    Return strsqlqry
+                    Return objtll.FnDSToXML(DSObj)
                 Else
-                    strsqlqry = ""
-                    Return strsqlqry
+                    Return ""
                 End If
             End If
         Catch ex As Exception
