@@ -82,20 +82,17 @@ Public Class DAL_DataLayer
         '*  ArgsOut             : Function Name  (  String )
         '*****************************************************************
 
-        Dim chrDcml As Char, chrDgtGrpng As Integer
+        Dim chrDcml As Char, intDgtGrpng As Integer
         chrDcml = "Y"
-        chrDgtGrpng = 1
+        intDgtGrpng = 1
 
         Dim intCnt As Long
         Dim strCurr As String, strDigits As String
 
-        Dim conv As Long
         Dim dblCurr As Double
-        Dim intVal As Integer
-        Dim chrCval As String
-        Dim intCval As String
+        Dim intCval As Integer
         Dim IsChar As Boolean
-        Dim strDigi As String
+        Dim strSign As String
         Dim strDecVal As String
 
         ' chrDcml is always "Y" here, so this branch always runs.
@@ -105,18 +102,16 @@ Public Class DAL_DataLayer
             ' has no catch.
             dblCurr = Math.Round(CDbl(curr), 2)
             curr = CStr(dblCurr)
-            chrCval = CStr(curr)
             ' This depends on CStr writing "." as the decimal separator. The decimal part, dot
             ' included, is taken from the rounded text.
-            intCval = InStr(chrCval, ".")
-            If Not (intCval = "0") Then
-                strDecVal = Mid$(chrCval, intCval)
+            intCval = InStr(curr, ".")
+            If Not (intCval = 0) Then
+                strDecVal = Mid$(curr, intCval)
             Else
                 strDecVal = ".00"
             End If
             ' Pads a single decimal digit, so 12.5 gives ".5", which becomes ".50".
             If Len(strDecVal) = 2 Then strDecVal = strDecVal & "0"
-            curr = CStr(curr)
             Dim dblRem As Double
             dblRem = 0
             If Not curr = "" Then
@@ -125,27 +120,25 @@ Public Class DAL_DataLayer
             End If
 
             If (dblRem < 0) Then
-                strDigi = "-"
-            Else : strDigi = ""
+                strSign = "-"
+            Else : strSign = ""
             End If
 
-            For intCnt = 1 To Len(CStr(dblRem / chrDgtGrpng))
-                If Not (Mid(CStr(dblRem / chrDgtGrpng), intCnt, 1) = ",") Then
-                    strDigits = strDigits & Mid(CStr(dblRem / chrDgtGrpng), intCnt, 1)
+            For intCnt = 1 To Len(CStr(dblRem / intDgtGrpng))
+                If Not (Mid(CStr(dblRem / intDgtGrpng), intCnt, 1) = ",") Then
+                    strDigits = strDigits & Mid(CStr(dblRem / intDgtGrpng), intCnt, 1)
                 End If
             Next
-            Dim intVal1 As String, strVal1 As String
+            Dim strWhole As String, strVal1 As String
             ' Only the whole part is grouped. The decimals held in strDecVal are appended at the
             ' end.
-            intVal1 = strDigi & Math.Floor(Math.Abs(CDbl(strDigits)))
-
-            intVal = IIf(intVal1 < "0.00", -1, 1)
+            strWhole = strSign & Math.Floor(Math.Abs(CDbl(strDigits)))
 
 
             Dim intCntr As Integer, intLen As Integer, intDgts As Integer
             intCntr = 0
 
-            intLen = Len(intVal1)
+            intLen = Len(strWhole)
 
 
 
@@ -157,21 +150,21 @@ Public Class DAL_DataLayer
                 If intDgts = intLen - 3 Then
                     ' No comma is added before the minus sign, so -123456 becomes "-1,23,456"
                     ' rather than "-,1,23,456".
-                    If Not (Mid(intVal1, intDgts, 1) = "-") Then
+                    If Not (Mid(strWhole, intDgts, 1) = "-") Then
                         strVal1 = strVal1 & ","
                     End If
                     IsChar = True
                 End If
                 If IsChar = True Then
                     If (intCntr Mod 2 = 0 And Not (intCntr = 0)) Then
-                        If Not (Mid(intVal1, intDgts, 1) = "-") Then
+                        If Not (Mid(strWhole, intDgts, 1) = "-") Then
                             strVal1 = strVal1 & ","
                         End If
                     End If
                     intCntr = intCntr + 1
                 End If
 
-                strVal1 = strVal1 & Mid(intVal1, intDgts, 1)
+                strVal1 = strVal1 & Mid(strWhole, intDgts, 1)
 
 
             Next
@@ -182,9 +175,9 @@ Public Class DAL_DataLayer
             Next
 
 
-            ' strDecVal always starts with "." and chrDgtGrpng is 1, so the decimals are always
+            ' strDecVal always starts with "." and intDgtGrpng is 1, so the decimals are always
             ' appended.
-            If (Not (strDecVal = "0") And chrDgtGrpng = 1) Then
+            If (Not (strDecVal = "0") And intDgtGrpng = 1) Then
                 strCurr = NewStr + strDecVal
             Else : strCurr = NewStr
             End If
@@ -213,35 +206,30 @@ Public Class DAL_DataLayer
         '*  ArgsOut             : Function Name  (  String )
         '*****************************************************************
 
-        Dim chrDcml As Char, chrDgtGrpng As Integer
+        Dim chrDcml As Char, intDgtGrpng As Integer
         chrDcml = "Y"
-        chrDgtGrpng = 1
+        intDgtGrpng = 1
 
         Dim intCnt As Long
         Dim strCurr As String, strDigits As String
 
-        Dim conv As Long
         Dim dblCurr As Double
-        Dim intVal As Integer
-        Dim chrCval As String
-        Dim intCval As String
+        Dim intCval As Integer
         Dim IsChar As Boolean
-        Dim strDigi As String
+        Dim strSign As String
         Dim strDecVal As String
 
         If ((chrDcml = "Y") Or (chrDcml = "y")) Then
             strDigits = ""
             dblCurr = Math.Round(CDbl(curr), 2)
             curr = CStr(dblCurr)
-            chrCval = CStr(curr)
-            intCval = InStr(chrCval, ".")
-            If Not (intCval = "0") Then
-                strDecVal = Mid$(chrCval, intCval)
+            intCval = InStr(curr, ".")
+            If Not (intCval = 0) Then
+                strDecVal = Mid$(curr, intCval)
             Else
                 strDecVal = ".00"
             End If
             If Len(strDecVal) = 2 Then strDecVal = strDecVal & "0"
-            curr = CStr(curr)
             Dim dblRem As Double
             dblRem = 0
             If Not curr = "" Then
@@ -250,25 +238,23 @@ Public Class DAL_DataLayer
             End If
 
             If (dblRem < 0) Then
-                strDigi = "-"
-            Else : strDigi = ""
+                strSign = "-"
+            Else : strSign = ""
             End If
 
-            For intCnt = 1 To Len(CStr(dblRem / chrDgtGrpng))
-                If Not (Mid(CStr(dblRem / chrDgtGrpng), intCnt, 1) = ",") Then
-                    strDigits = strDigits & Mid(CStr(dblRem / chrDgtGrpng), intCnt, 1)
+            For intCnt = 1 To Len(CStr(dblRem / intDgtGrpng))
+                If Not (Mid(CStr(dblRem / intDgtGrpng), intCnt, 1) = ",") Then
+                    strDigits = strDigits & Mid(CStr(dblRem / intDgtGrpng), intCnt, 1)
                 End If
             Next
-            Dim intVal1 As String, strVal1 As String
-            intVal1 = strDigi & Math.Floor(Math.Abs(CDbl(strDigits)))
-
-            intVal = IIf(intVal1 < "0.00", -1, 1)
+            Dim strWhole As String, strVal1 As String
+            strWhole = strSign & Math.Floor(Math.Abs(CDbl(strDigits)))
 
 
             Dim intCntr As Integer, intLen As Integer, intDgts As Integer
             intCntr = 0
 
-            intLen = Len(intVal1)
+            intLen = Len(strWhole)
 
 
 
@@ -277,21 +263,21 @@ Public Class DAL_DataLayer
             ' after reversal the digits keep their original order.
             For intDgts = intLen To 1 Step -1
                 If intDgts = intLen - 3 Then
-                    If Not (Mid(intVal1, intDgts, 1) = "-") Then
+                    If Not (Mid(strWhole, intDgts, 1) = "-") Then
                         strVal1 = strVal1
                     End If
                     IsChar = True
                 End If
                 If IsChar = True Then
                     If (intCntr Mod 2 = 0 And Not (intCntr = 0)) Then
-                        If Not (Mid(intVal1, intDgts, 1) = "-") Then
+                        If Not (Mid(strWhole, intDgts, 1) = "-") Then
                             strVal1 = strVal1
                         End If
                     End If
                     intCntr = intCntr + 1
                 End If
 
-                strVal1 = strVal1 & Mid(intVal1, intDgts, 1)
+                strVal1 = strVal1 & Mid(strWhole, intDgts, 1)
 
 
             Next
@@ -301,7 +287,7 @@ Public Class DAL_DataLayer
             Next
 
 
-            If (Not (strDecVal = "0") And chrDgtGrpng = 1) Then
+            If (Not (strDecVal = "0") And intDgtGrpng = 1) Then
                 strCurr = NewStr + strDecVal
             Else : strCurr = NewStr
             End If
