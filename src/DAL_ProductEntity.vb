@@ -131,21 +131,21 @@ Public Class DAL_ProductEntity
 
         Try
             DSObj = New DataSet
-            Dim delrecd(2) As String
+            Dim strResult(2) As String
             DSObj = objtxn.FuncSPRtnDS(uniqueid, "SAM_SelPrdMSt_SEL", colparam)
             If DSObj.Tables.Count <> 0 Then
                 If DSObj.Tables(0).Rows.Count > 0 Then
-                    delrecd(0) = -1
+                    strResult(0) = -1
                     ' These names become the XML element names. The procedure must return a second
                     ' table, or renaming it throws.
                     DSObj.DataSetName = "DETAIL"
                     DSObj.Tables(0).TableName = "SAM_tProductMst"
                     DSObj.Tables(1).TableName = "SAM_tPrdParams"
-                    delrecd(1) = objtll.FnDSToXML(DSObj)
-                    Return delrecd
+                    strResult(1) = objtll.FnDSToXML(DSObj)
+                    Return strResult
                 Else
-                    delrecd(0) = 0
-                    Return delrecd
+                    strResult(0) = 0
+                    Return strResult
                 End If
             End If
         Catch Ex As Exception

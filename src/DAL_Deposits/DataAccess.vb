@@ -118,20 +118,20 @@ Public Class DataAccess : Inherits MarshalByRefObject
         End Try
     End Function
 
-    Function FuncReturnTXTFile(ByVal strXMLFile As String, ByVal strSourceFile As String, ByVal strXLSFile As String) As Boolean
+    Function FuncReturnTXTFile(ByVal strXMLFile As String, ByVal strSourceFile As String, ByVal strXSLFile As String) As Boolean
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                Return SQLComp.FuncReturnTXTFile(strXMLFile, strSourceFile, strXLSFile)
+                Return SQLComp.FuncReturnTXTFile(strXMLFile, strSourceFile, strXSLFile)
             End If
         Catch
             Call Err.Raise(Err.Number)
         Finally
         End Try
     End Function
-    Function FuncReturnHTMLFile(ByVal strXMLFile As String, ByVal strHTMLFile As String, ByVal strXLSFile As String) As Boolean
+    Function FuncReturnHTMLFile(ByVal strXMLFile As String, ByVal strHTMLFile As String, ByVal strXSLFile As String) As Boolean
         Try
             If p_UdtDAType = UdtDataAccessType.SQL Then
-                Return SQLComp.FuncReturnHTMLFile(strXMLFile, strHTMLFile, strXLSFile)
+                Return SQLComp.FuncReturnHTMLFile(strXMLFile, strHTMLFile, strXSLFile)
             End If
         Catch
             Call Err.Raise(Err.Number)

@@ -532,7 +532,7 @@ Namespace DAL_Deposits
                 ' The loop starts at index 0, so @RETURN_VALUE is item 1 of the result. Each item
                 ' is keyed by its own parameter name.
                 For llngCnt = 0 To cnt
-                    FuncGetParameters.Add(cmdSQL.Parameters.Item(llngCnt).ParameterName, CStr(cmdSQL.Parameters.Item(llngCnt).ParameterName))
+                    FuncGetParameters.Add(cmdSQL.Parameters.Item(llngCnt).ParameterName, cmdSQL.Parameters.Item(llngCnt).ParameterName)
                 Next
             Catch ex As Exception
                 Err.Raise(Err.Number)
